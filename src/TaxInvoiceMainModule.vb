@@ -43,10 +43,12 @@ Module TaxInvoiceMainModule
                 ' Cancel is the only way out of the loop; any other dialog result is treated
                 ' as a successful login.
                 If SaleFrm.ShowDialog = Windows.Forms.DialogResult.Cancel Then
+                    SaleFrm.Dispose()
                     Exit Do
                 Else
                     ' Must be set before the loads below, which read the logged-in staff ID.
                     LoginStaffID = SaleFrm.xOutStaffInfo.iStaffID
+                    SaleFrm.Dispose()
                     '******************************************************************************************************
                     ' *** First Time Load Every Information - Program need to get every information before start Program
                     '******************************************************************************************************
