@@ -27,7 +27,7 @@ Public Class TaxInvoiceTests
         Dim xmlFile As New AMS.Profile.Xml With {.Name = sSettingFile}
         Dim asEntry() As String = {"IPAddress", "DBName", "ComputerID", "ShopID"}
         For i As Integer = 0 To asValue.Length - 1
-            xmlFile.SetValue("FrontDataSetting", asEntry(i), asValue(i))
+            xmlFile.SetValue(XML_DATABASENODENAME, asEntry(i), asValue(i))
         Next
     End Sub
 
