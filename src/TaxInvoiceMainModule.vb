@@ -13,7 +13,6 @@ Module TaxInvoiceMainModule
 
 
             Dim SaleFrm As FrontCenterObjectLib.FormUserPwd
-            Dim sMsg As String = ""
 
             Application.EnableVisualStyles()
             Application.DoEvents()
