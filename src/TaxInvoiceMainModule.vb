@@ -12,7 +12,7 @@ Module TaxInvoiceMainModule
         Try
 
 
-            Dim SaleFrm As FrontCenterObjectLib.FormUserPwd
+            Dim LoginFrm As FrontCenterObjectLib.FormUserPwd
 
             Application.EnableVisualStyles()
             Application.DoEvents()
@@ -35,19 +35,19 @@ Module TaxInvoiceMainModule
             ' *** Login To Use ***
             ' ********************
             Do While True
-                SaleFrm = New FrontCenterObjectLib.FormUserPwd(DefaultConn, DefaultDBUtil, LoginShopID, True, GlobalVariable.PERMISSION_FULLTAXINVOICE, True, True)
-                SaleFrm.Text = "Login To Use FullTax Invoice"
-                SaleFrm.ShowInTaskbar = True
+                LoginFrm = New FrontCenterObjectLib.FormUserPwd(DefaultConn, DefaultDBUtil, LoginShopID, True, GlobalVariable.PERMISSION_FULLTAXINVOICE, True, True)
+                LoginFrm.Text = "Login To Use FullTax Invoice"
+                LoginFrm.ShowInTaskbar = True
 
                 ' Cancel is the only way out of the loop; any other dialog result is treated
                 ' as a successful login.
-                If SaleFrm.ShowDialog = Windows.Forms.DialogResult.Cancel Then
-                    SaleFrm.Dispose()
+                If LoginFrm.ShowDialog = Windows.Forms.DialogResult.Cancel Then
+                    LoginFrm.Dispose()
                     Exit Do
                 Else
                     ' Must be set before the loads below, which read the logged-in staff ID.
-                    LoginStaffID = SaleFrm.xOutStaffInfo.iStaffID
-                    SaleFrm.Dispose()
+                    LoginStaffID = LoginFrm.xOutStaffInfo.iStaffID
+                    LoginFrm.Dispose()
                     '******************************************************************************************************
                     ' *** First Time Load Every Information - Program need to get every information before start Program
                     '******************************************************************************************************
