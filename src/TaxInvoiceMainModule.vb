@@ -166,9 +166,9 @@ Module TaxInvoiceMainModule
     ''' library gets a language, and nothing is reported.
     ''' </summary>
     Private Sub SetProgamLanguage(ByVal xmlFileName As String)
-        Dim asLangXmlFolder As String
+        Dim sLangXmlFolder As String
         Dim bIsFound As Boolean
-        Dim asLangFrontResFile As String
+        Dim sLangFrontResFile As String
         Dim xmlFile As New AMS.Profile.Xml
         Dim sValue As String
 
@@ -191,31 +191,31 @@ Module TaxInvoiceMainModule
         End If
 
         'Language
-        asLangXmlFolder = System.Windows.Forms.Application.StartupPath & System.IO.Path.DirectorySeparatorChar & GlobalVariable.XML_FRONT_LANGFOLDER & System.IO.Path.DirectorySeparatorChar
+        sLangXmlFolder = System.Windows.Forms.Application.StartupPath & System.IO.Path.DirectorySeparatorChar & GlobalVariable.XML_FRONT_LANGFOLDER & System.IO.Path.DirectorySeparatorChar
 
         ' Resources\Lang is preferred; Lang is used only when it is missing.
-        If IO.Directory.Exists(asLangXmlFolder) Then
+        If IO.Directory.Exists(sLangXmlFolder) Then
             bIsFound = True
         Else
             bIsFound = False
         End If
 
         If bIsFound = False Then
-            asLangXmlFolder = System.Windows.Forms.Application.StartupPath & System.IO.Path.DirectorySeparatorChar & GlobalVariable.XML_LANGFOLDER & System.IO.Path.DirectorySeparatorChar
+            sLangXmlFolder = System.Windows.Forms.Application.StartupPath & System.IO.Path.DirectorySeparatorChar & GlobalVariable.XML_LANGFOLDER & System.IO.Path.DirectorySeparatorChar
 
-            If Not IO.Directory.Exists(asLangXmlFolder) Then
+            If Not IO.Directory.Exists(sLangXmlFolder) Then
                 ' A newly created folder is empty, so the file check below fails and no
                 ' language is loaded.
-                IO.Directory.CreateDirectory(asLangXmlFolder)
+                IO.Directory.CreateDirectory(sLangXmlFolder)
             End If
         End If
-        asLangFrontResFile = asLangXmlFolder & GlobalVariable.XML_LANGFILE_FRONTRES
+        sLangFrontResFile = sLangXmlFolder & GlobalVariable.XML_LANGFILE_FRONTRES
 
-        If System.IO.File.Exists(asLangFrontResFile) Then
-            FrontCenterObjectLib.FrontLangLib.dtLangInfo = FrontCenterObjectLib.FrontLangLib.LoadLanguageXmlFile(asLangFrontResFile)
+        If System.IO.File.Exists(sLangFrontResFile) Then
+            FrontCenterObjectLib.FrontLangLib.dtLangInfo = FrontCenterObjectLib.FrontLangLib.LoadLanguageXmlFile(sLangFrontResFile)
             FrontCenterObjectLib.FrontLangLib.iLangID = GlobalVariable.DefaultLangID
 
-            FrontUtil.POSLanguageFunction.SetLanguageXMLFile(asLangXmlFolder)
+            FrontUtil.POSLanguageFunction.SetLanguageXMLFile(sLangXmlFolder)
             FrontUtil.POSLanguageFunction.POSLangID = GlobalVariable.DefaultLangID
         End If
 
