@@ -50,7 +50,7 @@ Public Class TaxInvoiceTests
         DefaultLangID = 1
         CallMain("SetProgamLanguage")
         Assert.Equal(2, DefaultLangID)
-        Assert.Equal("2", New AMS.Profile.Xml With {.Name = sSettingFile}.GetValue("FullTaxSetting", "FullTaxLangID", ""))
+        Assert.Equal("2", New AMS.Profile.Xml With {.Name = sSettingFile}.GetValue(XML_FULLTAXSETTINGNODENAME, "FullTaxLangID", ""))
     End Sub
 
     <Fact>
